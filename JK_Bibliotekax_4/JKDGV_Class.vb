@@ -19,6 +19,8 @@ Public Class JKDGV_Class
                    Optional _Zaznaczanie As Boolean = False, Optional _Wiersz As Integer = -1, Optional _Tabela As Object = Nothing, Optional _Dane As Object = Nothing)
         DGV = _DGV
         Kolumny = _Kolumny
+        ' The rows fit the grid's font, which may be taller than the designer's (Mono's is).
+        DGV.RowTemplate.Height = Math.Max(DGV.RowTemplate.Height, DGV.Font.Height + 6)
         Odswiez_DGV(True, _Dane.Dokumenty_VAT, False)
     End Sub
 

@@ -27,7 +27,7 @@ Public Module Module_JK_Tabele
             _Form.Tag = True
         Catch ex As Exception
             _Form.Tag = False
-            If _Pokaz_Komunikat Then JK_Komunikat(1, 20, "Brak połączenia z bazą danych", ex.Message)
+            If _Pokaz_Komunikat Then JK_Komunikat(1, 20, "Brak połączenia z bazą danych", ex.Message & If(ex.InnerException Is Nothing, "", vbNewLine & ex.GetBaseException.Message))
         End Try
     End Sub
 
