@@ -4,6 +4,7 @@
 # cdn.DokKodyJPKV7, cdn.Firma) from baza_konfiguracja.sql and baza_firma.sql.
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
+pg_lsclusters -h | grep -q '^15 *main' || pg_createcluster 15 main
 pg_ctlcluster 15 main start 2>/dev/null || true
 for i in $(seq 1 30); do pg_isready -q -h 127.0.0.1 && break; sleep 1; done
 psql_pg() { su postgres -c "psql -q -v ON_ERROR_STOP=1 $*"; }

@@ -6,6 +6,9 @@ Public Class Testy_Start
         Assert.Equal({"Firma Demo", "Firma Handlowa"}, f.ComboBox_Bazy_Wielofirmowosc.Items.Cast(Of DataRowView).Select(Function(r) r("Baz_Nazwa").ToString))
         Assert.True(f.SS_Gorny.Visible AndAlso f.SS_Dolny.Visible)
         Assert.Equal(0, Siatka(f).Rows.Count)
+        ' The company chosen in the list is the one the program reads.
+        f.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = 1
+        Assert.Equal("cdn_firma_handlowa", Baza_Firmy)
         f.Close()
     End Sub
 End Class
@@ -46,6 +49,7 @@ Public Class Testy_Wczytaj_XLS
         Dim wiersze = Siatka(f).Rows.Cast(Of DataGridViewRow).ToList
         ' The demo reads the first 10 rows of the sheet: FS/10 and FS/11 stay out.
         Assert.Equal(10, wiersze.Count)
+        Assert.False(Siatka(f).Columns("TypRejestru").Visible)
         Assert.True(f.Button_Zapisz.Enabled)
         Assert.Equal("Rozpocznij import, liczba dokumentów: 10", f.Button_Zapisz.Text)
         Dim pierwszy = wiersze(0)
