@@ -124,6 +124,9 @@ Module JK_Wczytaj_XLS
             _form.Button_Zapisz.Enabled = True
             _form.Button_Zapisz.text = "Rozpocznij import, liczba dokumentów: " & _Dokumenty.Dokumenty_VAT.Length
         Catch ex As Exception
+            ' The workbook is released also when the sheet could not be read.
+            excelConnection.Close()
+            excelConnection.Dispose()
             JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
             JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(_Tlo.Blad, _Ikona.Error, "Błąd", ex.Message)
         End Try

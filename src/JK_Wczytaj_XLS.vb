@@ -97,6 +97,9 @@ Public Module JK_Wczytaj_XLS
             _form.Button_Zapisz.Enabled = True
             _form.Button_Zapisz.text = "Rozpocznij import, liczba dokumentów: " & _Dokumenty.Dokumenty_VAT.Length
         Catch ex As Exception
+            ' The workbook is released also when the sheet could not be read.
+            excelConnection.Close()
+            excelConnection.Dispose()
             JK_Progres_Ukryj(JK_Progres)
             JK_Komunikat(1, 20, "Błąd", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
         End Try

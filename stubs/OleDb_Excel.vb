@@ -16,21 +16,27 @@ Namespace Global.System.Data.OleDb
             If m.Success Then FilePath = m.Groups(1).Value.Trim().Trim(""""c, "'"c)
         End Sub
 
-        ' Opens the workbook once to check that it exists and is a readable Excel file.
+        Private _plik As Global.System.IO.FileStream
+
+        ' Checks that the workbook exists and is a readable Excel file, then, like ACE, holds it
+        ' (others may only read it) until Close.
         Public Sub Open()
             Try
                 Using s As New Global.System.IO.FileStream(FilePath, Global.System.IO.FileMode.Open, Global.System.IO.FileAccess.Read, Global.System.IO.FileShare.ReadWrite)
                     Using r As Global.ExcelDataReader.IExcelDataReader = Global.ExcelDataReader.ExcelReaderFactory.CreateReader(s)
                     End Using
                 End Using
+                _plik = New Global.System.IO.FileStream(FilePath, Global.System.IO.FileMode.Open, Global.System.IO.FileAccess.Read, Global.System.IO.FileShare.Read)
             Catch ex As Global.System.Exception
                 Throw New Global.System.IO.IOException("Nie można otworzyć pliku '" & FilePath & "': " & ex.Message, ex)
             End Try
         End Sub
 
         Public Sub Close()
+            If _plik IsNot Nothing Then _plik.Dispose()
         End Sub
         Public Sub Dispose()
+            Close()
         End Sub
     End Class
 

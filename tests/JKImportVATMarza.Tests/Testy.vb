@@ -79,6 +79,7 @@ Public Class Testy_Wczytaj_XLS
         Dim okna = Zamykaj_Okna(Sub() Wczytaj(f, "marza.xlsx"))
         Rejestr_Zapisz(Opis_Arkusz, "Tabela 2", False)
         Assert.Contains("Tabela 3", Assert.Single(okna))
+        IO.File.Open(IO.Path.Combine(Katalog, "marza.xlsx"), IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Dispose()
         okna = Zamykaj_Okna(Sub() Wczytaj(f, "pusty.xlsx"))
         Assert.StartsWith("Błąd", Assert.Single(okna))
         Assert.False(f.Button_Zapisz.Enabled)
