@@ -140,9 +140,8 @@ Public Class Form1
                             ' The value was trimmed and upper-cased, so "brak" or an empty value
                             ' also skips adding a JPK code.
                             If kod_jpk <> "BRAK" And kod_jpk <> "" Then
-                                Dim ok_ As Object = DirectCast(vat_, CDNRVAT.IVAT).KodyJPKV7
                                 Dim znaleziony As Boolean = False
-                                For Each kod_jpk_IN As CDNHeal.DokKodyJPKV7Class In ok_
+                                For Each kod_jpk_IN As CDNHeal.DokKodyJPKV7Class In vat_.KodyJPKV7
                                     If kod_jpk_IN.Kod = kod_jpk Then
                                         znaleziony = True
                                         Exit For
@@ -153,13 +152,13 @@ Public Class Form1
                                 ' it. It is saved at once, so it stays on the record even if
                                 ' generating the margin document later fails or finds a duplicate.
                                 If znaleziony = False Then
-                                    DirectCast(vat_, CDNRVAT.IVAT).DodajKodJPKV7Bezwarunkowo(kod_jpk)
+                                    vat_.DodajKodJPKV7Bezwarunkowo(kod_jpk)
                                     JK_OPT_Sesja.Save()
                                 End If
                             End If
 
-                            zapis_vat = JK_OPT_Sesja.CreateObject("CDN.RejestryVAT", "VaN_VaNID=" & DirectCast(vat_, CDNRVAT.IVAT).ID) 'główna klasa vat z id dokumentu
-                            Dim rejestrMarza As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", DirectCast(vat_, CDNRVAT.IVAT).ID)
+                            zapis_vat = JK_OPT_Sesja.CreateObject("CDN.RejestryVAT", "VaN_VaNID=" & vat_.ID) 'główna klasa vat z id dokumentu
+                            Dim rejestrMarza As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", vat_.ID)
                             zapis_vat.ROSaveMode = 1
 
                             Dim platnoscDokumentu As Object = zapis_vat.PlatnoscDokumentu
@@ -167,7 +166,7 @@ Public Class Form1
                             platnoscDokumentu.RozliczeniaAutomatyczne = 0
                             platnoscDokumentu.BlokadaGeneracjiPlatnosciPrzyZapisie = 1
 
-                            rejestrMarza.GenerujFMarza(zapis_vat, rejestr_marza, _PK_Dokumenty_VAT.NrDokumentu, "23.00 2  0.00 0 PL", _PK_Dokumenty_VAT.Razem_Marza, DirectCast(vat_, CDNRVAT.IVAT).RazemNetto)
+                            rejestrMarza.GenerujFMarza(zapis_vat, rejestr_marza, _PK_Dokumenty_VAT.NrDokumentu, "23.00 2  0.00 0 PL", _PK_Dokumenty_VAT.Razem_Marza, vat_.RazemNetto)
 
                             Dim komunikat As String = ""
                             ' An empty result means no duplicate, and only then is the margin
