@@ -115,16 +115,16 @@ Public Class Form1
 
             Dim kod_jpk As String = Rejestr_Odczytaj("Ustaw domyślny kod JPK (np. MR_UZ) lub wpisz BRAK aby pominąć", False).ToString().Trim.ToUpper
             Dim rejestr_marza As String = Rejestr_Odczytaj("Rejestr dla dokumentów rozliczenia marży", False).ToString().Trim.ToUpper
-            For Each _PK_Dokumenty_VAT As Dokument_VAT_Class In _Dokumenty.Dokumenty_VAT
+            For Each _Dokument_VAT As Dokument_VAT_Class In _Dokumenty.Dokumenty_VAT
                 Try
                     _nr_kol += 1
-                    Form_Status_Dodaj_Opis("#SGeneruję zapisy vat (" & _nr_kol & " z " & _Dokumenty.Dokumenty_VAT.Length & ") dokument: " & _PK_Dokumenty_VAT.NrDokumentu & " dla kontrahenta: " & _PK_Dokumenty_VAT.Podmiot.Nazwa1, False, "", False, False)
-                    TSL_Status.Text = "(" & _nr_kol & " z " & _Dokumenty.Dokumenty_VAT.Length & ") " & _PK_Dokumenty_VAT.NrDokumentu & vbNewLine & _PK_Dokumenty_VAT.Podmiot.Nazwa1
+                    Form_Status_Dodaj_Opis("#SGeneruję zapisy vat (" & _nr_kol & " z " & _Dokumenty.Dokumenty_VAT.Length & ") dokument: " & _Dokument_VAT.NrDokumentu & " dla kontrahenta: " & _Dokument_VAT.Podmiot.Nazwa1, False, "", False, False)
+                    TSL_Status.Text = "(" & _nr_kol & " z " & _Dokumenty.Dokumenty_VAT.Length & ") " & _Dokument_VAT.NrDokumentu & vbNewLine & _Dokument_VAT.Podmiot.Nazwa1
                     My.Application.DoEvents()
 
                     ' Rows whose contractor name is the marker "Brak dokumentu!" are not
                     ' generated, but they still count towards the demo limit.
-                    If _PK_Dokumenty_VAT.Podmiot.Nazwa1 <> "Brak dokumentu!" Then
+                    If _Dokument_VAT.Podmiot.Nazwa1 <> "Brak dokumentu!" Then
 
                         Try
 
@@ -134,7 +134,7 @@ Public Class Form1
                             ' The document number is matched in the VAT register with single
                             ' quotes doubled, so a number containing an apostrophe stays inside
                             ' the string literal of the filter.
-                            Dim vat_ As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").item(" VaN_Dokument = '" & Replace(_PK_Dokumenty_VAT.NrDokumentu, "'", "''") & "' ")
+                            Dim vat_ As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").item(" VaN_Dokument = '" & Replace(_Dokument_VAT.NrDokumentu, "'", "''") & "' ")
                             Dim zapis_vat As CDNRVAT.VATClass
 
                             ' The value was trimmed and upper-cased, so "brak" or an empty value
@@ -158,7 +158,7 @@ Public Class Form1
                             End If
 
                             zapis_vat = JK_OPT_Sesja.CreateObject("CDN.RejestryVAT", "VaN_VaNID=" & vat_.ID) 'główna klasa vat z id dokumentu
-                            Dim rejestrMarza As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", vat_.ID)
+                            Dim zapis_marza As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", vat_.ID)
                             zapis_vat.ROSaveMode = 1
 
                             Dim platnoscDokumentu As Object = zapis_vat.PlatnoscDokumentu
@@ -166,40 +166,39 @@ Public Class Form1
                             platnoscDokumentu.RozliczeniaAutomatyczne = 0
                             platnoscDokumentu.BlokadaGeneracjiPlatnosciPrzyZapisie = 1
 
-                            rejestrMarza.GenerujFMarza(zapis_vat, rejestr_marza, _PK_Dokumenty_VAT.NrDokumentu, "23.00 2  0.00 0 PL", _PK_Dokumenty_VAT.Razem_Marza, vat_.RazemNetto)
+                            zapis_marza.GenerujFMarza(zapis_vat, rejestr_marza, _Dokument_VAT.NrDokumentu, "23.00 2  0.00 0 PL", _Dokument_VAT.Razem_Marza, vat_.RazemNetto)
 
-                            Dim komunikat As String = ""
                             ' An empty result means no duplicate, and only then is the margin
                             ' document saved; any other text is read below as a list of VaN_VaNID
                             ' values.
-                            komunikat = rejestrMarza.SprawdzDuplikatVATEx(False)
-                            If komunikat.Trim = "" Then
+                            Dim id_duplikatow As String = zapis_marza.SprawdzDuplikatVATEx(False)
+                            If id_duplikatow.Trim = "" Then
                                 JK_OPT_Sesja.Save()
 
                             Else
 
                                 ' The returned text is placed as is inside IN (...), so it must be
                                 ' a comma-separated list of IDs for the query to run.
-                                Dim dtrh As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & komunikat & ")", "", False, 0)
+                                Dim dt_duplikaty As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & id_duplikatow & ")", "", False, 0)
 
 
-                                Dim tmp As String = ""
-                                For Each row As DataRow In dtrh.Rows
-                                    tmp &= "Lp VAT2: " & row("VaN_Lp").ToString.Trim & " dokument: " & row("VaN_Dokument").Trim
-                                    tmp += " , "
+                                Dim opis_duplikatow As String = ""
+                                For Each row As DataRow In dt_duplikaty.Rows
+                                    opis_duplikatow &= "Lp VAT2: " & row("VaN_Lp").ToString.Trim & " dokument: " & row("VaN_Dokument").Trim
+                                    opis_duplikatow += " , "
                                 Next
 
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & vat_.Dokument & ") duplikacja z dokumentem(ami): " & tmp, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & vat_.Dokument & ") duplikacja z dokumentem(ami): " & opis_duplikatow, False, "", False, False)
                                 Form_StatusTree_Opis_AddNew(_TN_Status.Błąd,
-                                            "Błąd generowania zapisu VAT! - (" & vat_.Dokument & ") duplikacja z dokumentem(ami): " & tmp,
+                                            "Błąd generowania zapisu VAT! - (" & vat_.Dokument & ") duplikacja z dokumentem(ami): " & opis_duplikatow,
                                             _TN_Poziom.Zakończono, -1, _TN_Image.Stop_1, False, _Tlo.Czerwone, _TN_Poziom.Opis)
                             End If
                             JK_Redukuj_Pamiec()
                         Catch ex As Exception
                             If Not IsNothing(ex.InnerException) Then
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message & vbNewLine & ex.InnerException.Message & vbNewLine & _PK_Dokumenty_VAT.NrDokumentu, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message & vbNewLine & ex.InnerException.Message & vbNewLine & _Dokument_VAT.NrDokumentu, False, "", False, False)
                             Else
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message & vbNewLine & _PK_Dokumenty_VAT.NrDokumentu, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message & vbNewLine & _Dokument_VAT.NrDokumentu, False, "", False, False)
                             End If
                         End Try
                     Else
@@ -213,7 +212,7 @@ Public Class Form1
                         Exit For
                     End If
                 Catch ex As Exception
-                    Form_Status_Dodaj_Opis("#CBłąd! => " & _PK_Dokumenty_VAT.NrDokumentu, False, "", False, False)
+                    Form_Status_Dodaj_Opis("#CBłąd! => " & _Dokument_VAT.NrDokumentu, False, "", False, False)
                 End Try
             Next
             ' Logout runs once after the loop, including after the demo limit ends it early. It
