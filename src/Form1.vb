@@ -76,7 +76,7 @@ Public Class Form1
 
         dt = Tabela_Select("Fir_Wartosc", "cdn.Firma", "fir_numer=1494", "", False, 0)
         ' When the query returns no row, sprawdzanie_NIP keeps its default of True.
-        If dt.Rows.Count > 0 Then sprawdzanie_NIP = IIf(dt.Rows(0)("Fir_Wartosc") = "1", True, False)
+        If dt.Rows.Count > 0 Then sprawdzanie_NIP = (dt.Rows(0)("Fir_Wartosc") = "1")
 
         _load = False
         TSL_Status.Visible = True
@@ -89,7 +89,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button_Zapisz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Zapisz.Click
-        If Not IsNothing(Form_Status_Formatka) Then If Form_Status_Formatka.Visible Then Form_Status_Formatka.Select()
+        If Not IsNothing(Form_Status_Formatka) AndAlso Form_Status_Formatka.Visible Then Form_Status_Formatka.Select()
         If JK_CDN_Logowanie_OPT("KB;KP", Me.ComboBox_Bazy_Wielofirmowosc, New CDNBase.ApplicationClass, JK_OPT_Login, False, Nothing, False) Then
             Dodaj_Vat_New()
             ' The button is disabled after any run that passed login, whatever the outcome of the
