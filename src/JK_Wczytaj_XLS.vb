@@ -9,23 +9,22 @@ Public Module JK_Wczytaj_XLS
     Sub Wczytaj_XLS(_form As Object)
         _form.Button_Zapisz.Enabled = False
         _form.Button_Zapisz.text = "Rozpocznij import"
-        Dim EWM_Open_FileDialog As New OpenFileDialog
-        EWM_Open_FileDialog.Filter = "Excel 2007|*.xlsx|Excel 97-2003|*.xls"
-        EWM_Open_FileDialog.FileName = "*.xlsx"
-        EWM_Open_FileDialog.ShowDialog()
+        Dim _OpenFileDialog As New OpenFileDialog
+        _OpenFileDialog.Filter = "Excel 2007|*.xlsx|Excel 97-2003|*.xls"
+        _OpenFileDialog.FileName = "*.xlsx"
+        _OpenFileDialog.ShowDialog()
         _form.Refresh()
         ' Earlier results are cleared, even when the dialog is cancelled.
         _Dokumenty.Dokumenty_VAT = Nothing
         ' The dialog keeps its default "*.xlsx" (or "*.xls") name when it is cancelled, so that
         ' name means no file was picked.
-        If EWM_Open_FileDialog.FileName <> "*.xls" And EWM_Open_FileDialog.FileName <> "*.xlsx" Then
+        If _OpenFileDialog.FileName <> "*.xls" And _OpenFileDialog.FileName <> "*.xlsx" Then
             JK_Progres_Pokaz_Center_Form(_form, JK_Progres)
             Try
-                Dim DB_Koneksyn_String As String = ""
                 ' HDR=Yes takes column names from the first row. IMEX=1 reads mixed-type columns
                 ' as text.
-                DB_Koneksyn_String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & EWM_Open_FileDialog.FileName & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=1"""
-                excelConnection = New System.Data.OleDb.OleDbConnection(DB_Koneksyn_String)
+                Dim ConnectionString As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & _OpenFileDialog.FileName & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=1"""
+                excelConnection = New System.Data.OleDb.OleDbConnection(ConnectionString)
                 excelConnection.Open()
                 Wczytaj_XLS1(_form)
             Catch ex As Exception
@@ -59,17 +58,17 @@ Public Module JK_Wczytaj_XLS
             ' message.
             DS_Arkusz = DS_Arkusz.Select("1=1 and not [" & ColumnName & "] is null and [" & ColumnName & "]  <> '" & ColumnName_Value_KoniecDanych.Replace("'", "''") & "'", "[" & ColumnName & "] ASC").CopyToDataTable
 
-            Dim Dokument As New JK_Struktury.Dokument_VAT_Class
-            Dim DS_MSSQL As New DataTable
-            For Each Exel_Row As DataRow In DS_Arkusz.Rows
+            Dim Dokument As JK_Struktury.Dokument_VAT_Class
+            Dim DS_MSSQL As DataTable
+            For Each Excel_Row As DataRow In DS_Arkusz.Rows
                 ' The filter lets whitespace-only numbers through; they are skipped here.
-                If (Exel_Row(ColumnName) & "").ToString.Trim <> "" Then
+                If (Excel_Row(ColumnName) & "").Trim <> "" Then
                     Dokument = New JK_Struktury.Dokument_VAT_Class
-                    Dokument.NrDokumentu = (Exel_Row(ColumnName) & "").ToString.Trim
-                    Dim _pozycje As New JK_Struktury.Dokument_VAT_Class.Pozycja
+                    Dokument.NrDokumentu = (Excel_Row(ColumnName) & "").Trim
+                    Dim _pozycja As New JK_Struktury.Dokument_VAT_Class.Pozycja
                     ' Dots become commas so the margin parses where a comma is the decimal
                     ' separator.
-                    _pozycje.Marza_Kwota = Exel_Row("Suma z marża").ToString.Replace(".", ",")
+                    _pozycja.Marza_Kwota = Excel_Row("Suma z marża").ToString.Replace(".", ",")
                     ' Quotes are doubled because the document number is pasted into the SQL text.
                     DS_MSSQL = Module_JK_Tabele.Tabela_Select("*", "cdn.VatNag", " VaN_Dokument = '" & Dokument.NrDokumentu.Replace("'", "''") & "' ", "", False, 0)
                     If Not IsNothing(DS_MSSQL) AndAlso DS_MSSQL.Rows.Count > 0 Then
@@ -79,13 +78,13 @@ Public Module JK_Wczytaj_XLS
                         Dokument.DataOperacji = DS_MSSQL.Rows(0)("VaN_DataOpe")
                         Dokument.Podmiot.Nazwa_rozbij_na_123(DS_MSSQL.Rows(0)("VaN_KntNazwa1") & " " & DS_MSSQL.Rows(0)("VaN_KntNazwa2") & " " & DS_MSSQL.Rows(0)("VaN_KntNazwa3"))
                         Dokument.RodzajTransakcji = DS_MSSQL.Rows(0)("VaN_Export")
-                        _pozycje.Netto = DS_MSSQL.Rows(0)("VaN_RazemNetto")
+                        _pozycja.Netto = DS_MSSQL.Rows(0)("VaN_RazemNetto")
                     Else
                         Dokument.TypRejestru = JK_Struktury.Dokument_VAT_Class._TypRejestru._Brak
                         Dokument.Rejestr = ""
                         Dokument.Podmiot.Nazwa_rozbij_na_123("Brak dokumentu!")
                     End If
-                    Dokument.Pozycje_AddNew(_pozycje)
+                    Dokument.Pozycje_AddNew(_pozycja)
                     _Dokumenty.AddNew(Dokument)
                 End If
             Next
