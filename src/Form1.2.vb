@@ -38,7 +38,7 @@ Public Class Form1
         ' Add any initialization after the InitializeComponent() call.
 
         MyApp_Par_Dodatkowe.AddNew("Ustaw domyślny kod JPK (np. MR_UZ) lub wpisz BRAK aby pominąć", "BRAK")
-        ' The keys read back at 314 and 315 must match these texts exactly.
+        ' Dodaj_Vat_New reads the keys back by these texts, so they must match exactly.
         MyApp_Par_Dodatkowe.AddNew("Rejestr dla dokumentów rozliczenia marży", "WEW(S)")
         MyApp_Par_Dodatkowe.AddNew("Nazwa arkusza do importu", "Tabela 2")
         MyApp_Par_Dodatkowe.AddNew("Nazwa kolumny do odszukania dokumentu", "Etykiety wierszy")
@@ -66,19 +66,9 @@ Public Class Form1
 
         My.Application.DoEvents()
 
-        Dim DGV2 As DataGridView = DGV
-        Dim Dane2 As New JKDGV_Class.Kolumny_Class
-        Dim Edit As New CheckBox With {.Name = "CheckBox_EditOnGrid", .Checked = False}
-        Dim AutoSzukanie As New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True}
-        Dim Button_Odswiez As New Button With {.Name = "Button_Odswiez"}
-
-        Dim Dokumenty As Dokumenty_VAT_Class = JK_Wczytaj_XLS._Dokumenty
-
-        JK_Wczytaj_XLS.JKDGV = New JKDGV_Class(DGV2, Dane2, Edit, Nothing, Nothing, Nothing, AutoSzukanie, Button_Odswiez, True, Nothing, Nothing, Nothing, Nothing, Nothing, JKDGV_Class.DataSource_Type_Enum.Dokumenty_VAT, Nothing, Nothing, "", "", False, -1, Nothing, Dokumenty)
-
-
-        JK_Wczytaj_XLS._Dokumenty = Dokumenty
-        DGV = DGV2
+        JK_Wczytaj_XLS.JKDGV = New JKDGV_Class(DGV, New JKDGV_Class.Kolumny_Class, New CheckBox With {.Name = "CheckBox_EditOnGrid", .Checked = False}, Nothing, Nothing, Nothing,
+                                               New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True}, New Button With {.Name = "Button_Odswiez"},
+                                               True, Nothing, Nothing, Nothing, Nothing, Nothing, JKDGV_Class.DataSource_Type_Enum.Dokumenty_VAT, Nothing, Nothing, "", "", False, -1, Nothing, JK_Wczytaj_XLS._Dokumenty)
 
         JK_Wczytaj_XLS.JKDGV.Ukryj_Kolumne("Waluta")
         JK_Wczytaj_XLS.JKDGV.Ukryj_Kolumne("TypRejestru")
@@ -94,7 +84,7 @@ Public Class Form1
         Dim T1 As DataTable = Tabela_Select("Fir_Wartosc", "cdn.Firma", "fir_numer=1494", "", False, 0)
         ' When the row is missing, NIP checking stays on; when it exists, only the value "1" keeps
         ' it on.
-        If T1.Rows.Count > 0 Then sprawdzanie_NIP = IIf(T1.Rows(0).Item("Fir_Wartosc") = "1", True, False)
+        If T1.Rows.Count > 0 Then sprawdzanie_NIP = (T1.Rows(0).Item("Fir_Wartosc") = "1")
 
 
         _load = False
@@ -209,10 +199,9 @@ Public Class Form1
 
                             vatT.GenerujFMarza(vat2, _rejestr_importu_marzy, Pytanie.NrDokumentu, "23.00 2  0.00 0 PL", Pytanie.Razem_Marza, rvat.RazemNetto)
 
-                            Dim _sprawdz_duplikat As String = "" 'avoid crash
                             ' The result is a list of VaN_VaNID values that goes straight into the
                             ' IN clause below; blank means no duplicate.
-                            _sprawdz_duplikat = vatT.SprawdzDuplikatVATEx(0)
+                            Dim _sprawdz_duplikat As String = vatT.SprawdzDuplikatVATEx(0)
 
                             ' The session is saved only when no duplicate is found; otherwise the
                             ' duplicates are reported and nothing more is saved for this document.
