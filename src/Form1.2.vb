@@ -81,10 +81,10 @@ Public Class Form1
         oo()
 
         'blok odczytu konfiguracji systemu, czy sprawdzac nip
-        Dim T1 As DataTable = Tabela_Select("Fir_Wartosc", "cdn.Firma", "fir_numer=1494", "", False, 0)
+        Dim dt As DataTable = Tabela_Select("Fir_Wartosc", "cdn.Firma", "fir_numer=1494", "", False, 0)
         ' When the row is missing, NIP checking stays on; when it exists, only the value "1" keeps
         ' it on.
-        If T1.Rows.Count > 0 Then sprawdzanie_NIP = (T1.Rows(0).Item("Fir_Wartosc") = "1")
+        If dt.Rows.Count > 0 Then sprawdzanie_NIP = (dt.Rows(0).Item("Fir_Wartosc") = "1")
 
 
         _load = False
@@ -135,23 +135,23 @@ Public Class Form1
             Dim _rejestr_importu_marzy As String = Rejestr_Odczytaj("Rejestr dla dokumentów rozliczenia marży", False).ToString.Trim.ToUpper
 
 
-            For Each Pytanie In JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT
+            For Each _Dokument_VAT In JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT
 
                 Try
 
                     Licznik_Dodany += 1
 
-                    Form_Status_Dodaj_Opis("#SGeneruję zapisy vat (" & Licznik_Dodany & " z " & JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT.Length & ") dokument: " & Pytanie.NrDokumentu & " dla kontrahenta: " & Pytanie.Podmiot.Nazwa1, False, "", False, False)
+                    Form_Status_Dodaj_Opis("#SGeneruję zapisy vat (" & Licznik_Dodany & " z " & JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT.Length & ") dokument: " & _Dokument_VAT.NrDokumentu & " dla kontrahenta: " & _Dokument_VAT.Podmiot.Nazwa1, False, "", False, False)
 
 
-                    TSL_Status.Text = "(" & Licznik_Dodany & " z " & JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT.Length & ") " & Pytanie.NrDokumentu & vbCrLf & Pytanie.Podmiot.Nazwa1
+                    TSL_Status.Text = "(" & Licznik_Dodany & " z " & JK_Wczytaj_XLS._Dokumenty.Dokumenty_VAT.Length & ") " & _Dokument_VAT.NrDokumentu & vbCrLf & _Dokument_VAT.Podmiot.Nazwa1
 
 
                     My.Application.DoEvents()
 
                     ' Rows marked "Brak dokumentu!" are skipped, but they were already counted at
                     ' the top of the loop, so they still count toward the demo limit.
-                    If Pytanie.Podmiot.Nazwa1 <> "Brak dokumentu!" Then
+                    If _Dokument_VAT.Podmiot.Nazwa1 <> "Brak dokumentu!" Then
 
 
                         Try
@@ -160,22 +160,22 @@ Public Class Form1
                             JK_OPT_Sesja = JK_OPT_Login.CreateSession
                             ' Single quotes in the document number are doubled so the number stays
                             ' inside the SQL string literal of the filter.
-                            Dim rvat As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").item(" VaN_Dokument = '" & Pytanie.NrDokumentu.Replace("'", "''") & "' ")
+                            Dim rvat As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").item(" VaN_Dokument = '" & _Dokument_VAT.NrDokumentu.Replace("'", "''") & "' ")
 
                             ' An empty parameter skips the JPK code, just like BRAK.
                             If _domyslny_kod_jpk <> "BRAK" And _domyslny_kod_jpk <> "" Then
-                                Dim Flager_KodU As Boolean = False
+                                Dim znaleziony As Boolean = False
 
                                 ' The code is added only when the entry does not already have it,
                                 ' so running the import again does not add it twice.
                                 For Each KodJPK As CDNHeal.DokKodyJPKV7Class In rvat.KodyJPKV7
                                     If KodJPK.Kod = _domyslny_kod_jpk Then
-                                        Flager_KodU = True
+                                        znaleziony = True
                                         Exit For
                                     End If
                                 Next
 
-                                If Flager_KodU = False Then
+                                If znaleziony = False Then
                                     rvat.DodajKodJPKV7Bezwarunkowo(_domyslny_kod_jpk)
                                     ' The JPK code is saved at once, so it stays on the entry even
                                     ' when the margin entry below is rejected as a duplicate or
@@ -186,41 +186,41 @@ Public Class Form1
 
                             End If
 
-                            Dim vat2 As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObject("CDN.RejestryVAT", "VaN_VaNID=" & rvat.ID)
-                            Dim vatT As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", rvat.ID)
+                            Dim zapis_vat As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObject("CDN.RejestryVAT", "VaN_VaNID=" & rvat.ID)
+                            Dim zapis_marza As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObjectEx("CDN.REJESTRYVAT", "0", rvat.ID)
 
                             ' These payment settings are set on the source entry before the margin
                             ' entry is generated from it.
-                            vat2.ROSaveMode = 1
-                            Dim r As Object = vat2.PlatnoscDokumentu
-                            r.RozliczanieZaliczek = 0
-                            r.RozliczeniaAutomatyczne = 0
-                            r.BlokadaGeneracjiPlatnosciPrzyZapisie = 1
+                            zapis_vat.ROSaveMode = 1
+                            Dim platnoscDokumentu As Object = zapis_vat.PlatnoscDokumentu
+                            platnoscDokumentu.RozliczanieZaliczek = 0
+                            platnoscDokumentu.RozliczeniaAutomatyczne = 0
+                            platnoscDokumentu.BlokadaGeneracjiPlatnosciPrzyZapisie = 1
 
-                            vatT.GenerujFMarza(vat2, _rejestr_importu_marzy, Pytanie.NrDokumentu, "23.00 2  0.00 0 PL", Pytanie.Razem_Marza, rvat.RazemNetto)
+                            zapis_marza.GenerujFMarza(zapis_vat, _rejestr_importu_marzy, _Dokument_VAT.NrDokumentu, "23.00 2  0.00 0 PL", _Dokument_VAT.Razem_Marza, rvat.RazemNetto)
 
                             ' The result is a list of VaN_VaNID values that goes straight into the
                             ' IN clause below; blank means no duplicate.
-                            Dim _sprawdz_duplikat As String = vatT.SprawdzDuplikatVATEx(0)
+                            Dim id_duplikatow As String = zapis_marza.SprawdzDuplikatVATEx(0)
 
                             ' The session is saved only when no duplicate is found; otherwise the
                             ' duplicates are reported and nothing more is saved for this document.
-                            If _sprawdz_duplikat.Trim = "" Then
+                            If id_duplikatow.Trim = "" Then
 
                                 JK_OPT_Sesja.Save()
 
                             Else
 
-                                Dim Tabela_Duplikat_retdata As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & _sprawdz_duplikat & ")", "", False, 0)
+                                Dim dt_duplikaty As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & id_duplikatow & ")", "", False, 0)
 
-                                Dim blad_ze_poczatkowy_lp_z_przeniesionego_VAT As String = ""
-                                For Each dr_t As System.Data.DataRow In Tabela_Duplikat_retdata.Rows
-                                    blad_ze_poczatkowy_lp_z_przeniesionego_VAT += "Lp VAT2: " & dr_t.Item("VaN_Lp").ToString.Trim & " dokument: " & dr_t.Item("VaN_Dokument").Trim
-                                    blad_ze_poczatkowy_lp_z_przeniesionego_VAT += " , "
+                                Dim opis_duplikatow As String = ""
+                                For Each dr_t As System.Data.DataRow In dt_duplikaty.Rows
+                                    opis_duplikatow += "Lp VAT2: " & dr_t.Item("VaN_Lp").ToString.Trim & " dokument: " & dr_t.Item("VaN_Dokument").Trim
+                                    opis_duplikatow += " , "
                                 Next
 
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & rvat.Dokument & ") duplikacja z dokumentem(ami): " & blad_ze_poczatkowy_lp_z_przeniesionego_VAT, False, "", False, False)
-                                Form_StatusTree_Opis_AddNew(_TN_Status.Blad, "Błąd generowania zapisu VAT! - (" & rvat.Dokument & ") duplikacja z dokumentem(ami): " & blad_ze_poczatkowy_lp_z_przeniesionego_VAT, _TN_Poziom.P2_Info, -1, _TN_Image.Blad, False, _Tlo.Brak, _TN_Poziom.P1)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & rvat.Dokument & ") duplikacja z dokumentem(ami): " & opis_duplikatow, False, "", False, False)
+                                Form_StatusTree_Opis_AddNew(_TN_Status.Blad, "Błąd generowania zapisu VAT! - (" & rvat.Dokument & ") duplikacja z dokumentem(ami): " & opis_duplikatow, _TN_Poziom.P2_Info, -1, _TN_Image.Blad, False, _Tlo.Brak, _TN_Poziom.P1)
 
                             End If
 
@@ -231,9 +231,9 @@ Public Class Form1
                             ' The inner exception message is added when there is one, because it
                             ' often carries the actual cause.
                             If Not IsNothing(ex.InnerException) Then
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message & vbCrLf & Pytanie.NrDokumentu, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message & vbCrLf & _Dokument_VAT.NrDokumentu, False, "", False, False)
                             Else
-                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbCrLf & ex.Message & vbCrLf & Pytanie.NrDokumentu, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbCrLf & ex.Message & vbCrLf & _Dokument_VAT.NrDokumentu, False, "", False, False)
                             End If
 
 
@@ -254,7 +254,7 @@ Public Class Form1
                 Catch ex As Exception
                     ' Errors outside the inner Try are logged with the document number only, and
                     ' the loop goes on to the next document.
-                    Form_Status_Dodaj_Opis("#CBłąd! => " & Pytanie.NrDokumentu, False, "", False, False)
+                    Form_Status_Dodaj_Opis("#CBłąd! => " & _Dokument_VAT.NrDokumentu, False, "", False, False)
                 End Try
 
             Next
