@@ -75,8 +75,8 @@ Module JK_Wczytaj_XLS
             ' message below.
             dt = dt.Select("1=1 and not [" & Nazwa_Pola & "] is null and [" & Nazwa_Pola & "]  <> '" & Wartosc_Konczaca_Dane & "'", "[" & Nazwa_Pola & "] ASC").CopyToDataTable
 
-            Dim _Dokument As New Dokument_VAT_Class
-            Dim TabelaVatNag As New DataTable
+            Dim _Dokument As Dokument_VAT_Class
+            Dim TabelaVatNag As DataTable
 
             For q = 0 To dt.Rows.Count - 1
                 If (dt.Rows(q)(Nazwa_Pola) & "").ToString.Trim <> "" Then
